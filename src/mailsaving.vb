@@ -42,6 +42,8 @@ Module mailsaving
             notes()
         ElseIf context = "task" Then
             task()
+        ElseIf context = "form" Then
+            Application.Run(New Form1)
         Else
             ' Any unrecognised word saves an e-mail.
             mail()
