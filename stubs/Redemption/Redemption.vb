@@ -8,8 +8,6 @@
 ' - an item is the file "<n>.item" in its folder, a line a value, "Name: value", where a backslash,
 '   CR and LF are written \\, \r and \n; "Kind: k" first, a line "To: name" a recipient and
 '   "Attachment: file" an attachment, copied beside it as "<n>-<file name>".
-Imports System.IO
-Imports System.Linq
 
 Namespace Redemption
 
