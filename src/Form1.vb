@@ -25,6 +25,7 @@ Public Class Form1
                 objnewMessage.SenderEmailAddress = "sender@mail.example"
                 objnewMessage.Save()
             End If
+            objsession.Logoff()
         End If
     End Sub
 

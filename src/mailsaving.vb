@@ -52,7 +52,7 @@ Module mailsaving
     ''' <summary>
     ''' Reads saving.txt line by line. PSTFILENAME lines create stores and FOLDERNAME lines create
     ''' folder trees, in file order. A folder inside a new store therefore needs the store's line
-    ''' first. Any exception stops reading the rest of the file and is discarded. Always returns "".
+    ''' first. A folder line that throws is skipped and reading goes on. Always returns "".
     ''' </summary>
     Function create()
         Try
@@ -90,7 +90,10 @@ Module mailsaving
                             ' "contact".
                             folderpath = Trim(Mid(array(0), InStr(array(0), "FOLDERNAME:") + 12))
                             foldertype = Trim(Mid(array(1), InStr(array(1), "type:") + 6))
-                            createfolder(folderpath, foldertype)
+                            Try
+                                createfolder(folderpath, foldertype)
+                            Catch ex As Exception
+                            End Try
                         End If
                     End If
                 End While
@@ -164,7 +167,7 @@ Module mailsaving
                 End If
             Next
             ' An exception outside the inner Try blocks skips this logoff and reaches create,
-            ' which discards it and stops reading saving.txt.
+            ' which discards it and goes on with the next line of saving.txt.
             rdoSession.Logoff()
         End If
         createfolder = ""
@@ -320,7 +323,7 @@ Module mailsaving
                     Try
                         ' The parsed value is turned back into text with the current culture
                         ' before it reaches SentOn, which converts it again.
-                        Dim sentDateValue As DateTime = DateTime.Parse(SentDate, CultureInfo.CreateSpecificCulture("en-US"))
+                        Dim sentDateValue As DateTime = DateTime.Parse(SentDate, CultureInfo.CreateSpecificCulture("en-GB"))
                         SentDate = sentDateValue.ToString()
                         NewMailItem.SentOn = SentDate
                     Catch ex As Exception
@@ -468,7 +471,7 @@ Module mailsaving
                         SentDate = Strings.Replace(SentDate, "Nov", "11")
                         SentDate = Strings.Replace(SentDate, "Dec", "12")
                         Try
-                            Dim sentDateValue As DateTime = DateTime.Parse(SentDate, CultureInfo.CreateSpecificCulture("en-US"))
+                            Dim sentDateValue As DateTime = DateTime.Parse(SentDate, CultureInfo.CreateSpecificCulture("en-GB"))
                             SentDate = sentDateValue.ToString()
                             NewNoteItem.SentOn = SentDate
                         Catch ex As Exception
@@ -826,7 +829,7 @@ Module mailsaving
                         Start = Strings.Replace(Start, "Nov", "11")
                         Start = Strings.Replace(Start, "Dec", "12")
                         Try
-                            Dim startValue As DateTime = DateTime.Parse(Start, CultureInfo.CreateSpecificCulture("en-US"))
+                            Dim startValue As DateTime = DateTime.Parse(Start, CultureInfo.CreateSpecificCulture("en-GB"))
                             Start = startValue.ToString()
                             NewApptItem.Start = Start
                             NewApptItem.SentOn = Start
@@ -849,7 +852,7 @@ Module mailsaving
                         enddate = Strings.Replace(enddate, "Nov", "11")
                         enddate = Strings.Replace(enddate, "Dec", "12")
                         Try
-                            Dim endValue As DateTime = DateTime.Parse(enddate, CultureInfo.CreateSpecificCulture("en-US"))
+                            Dim endValue As DateTime = DateTime.Parse(enddate, CultureInfo.CreateSpecificCulture("en-GB"))
                             enddate = endValue.ToString()
                             NewApptItem.End = enddate
                         Catch ex As Exception
@@ -1252,7 +1255,7 @@ Module mailsaving
                                 contactstr = Strings.Replace(contactstr, "Nov", "11")
                                 contactstr = Strings.Replace(contactstr, "Dec", "12")
                                 Try
-                                    Dim contactdate As DateTime = DateTime.Parse(contactstr, CultureInfo.CreateSpecificCulture("en-US"))
+                                    Dim contactdate As DateTime = DateTime.Parse(contactstr, CultureInfo.CreateSpecificCulture("en-GB"))
                                     contactstr = contactdate.ToString()
                                     NewContactItem.Birthday = contactstr
                                 Catch ex As Exception
@@ -1457,7 +1460,7 @@ Module mailsaving
                         emaildate = Strings.Replace(emaildate, "Nov", "11")
                         emaildate = Strings.Replace(emaildate, "Dec", "12")
                         Try
-                            emaildate = DateTime.Parse(emaildate, CultureInfo.CreateSpecificCulture("en-US")).ToString()
+                            emaildate = DateTime.Parse(emaildate, CultureInfo.CreateSpecificCulture("en-GB")).ToString()
                             ' SentOn and ReceivedTime always get the same value. That is the
                             ' parsed date, or the current time when the date is missing or fails
                             ' to parse.

@@ -18,7 +18,7 @@ Public Class CommandTests
             "--XX", "Content-Type: text/plain", "", "Imported body",
             "--XX", "Content-Type: text/plain", "Content-Disposition: attachment; filename=""notes.txt""", "", "from the message", "--XX--")
         user.Save("mail", "FolderPath: \\Mailbox - Alex Sample\Inbox", "SUBJECT: Quarterly report", "TO: frank@mail.example",
-                  "CC: grace@mail.example", "BCC: heidi@mail.example", "TYPE: txt", "DATE: Mar 12 2010 10:15", "PATH: " & message,
+                  "CC: grace@mail.example", "BCC: heidi@mail.example", "TYPE: txt", "DATE: Fri, 12 Mar 2010 10:15", "PATH: " & message,
                   "ATTA: " & user.Write("a.txt", "A") & ";" & user.Write("b.txt", "B"),
                   "BPATH: " & user.Write("body.txt", "first line", "second line"))
         User.AssertHolds(user.Items("Inbox").Single(), "Kind: 0", "Sent: True", "UnRead: True", "Subject: Quarterly report",
@@ -33,7 +33,7 @@ Public Class CommandTests
         Dim user As New User
         user.Create()
         user.Write("conatctsaving.txt", "<br>dan3@mail.example<br><br>Engineer<br>555-0100" & String.Concat(Enumerable.Repeat("<br>", 22)) &
-                   "Elm Street 1<newlinebreak>Flat 2" & String.Concat(Enumerable.Repeat("<br>", 10)) & "Jul 4 1980<br>Jr.<br>Plumber<br>")
+                   "Elm Street 1<newlinebreak>Flat 2" & String.Concat(Enumerable.Repeat("<br>", 10)) & "4 Jul 1980<br>Jr.<br>Plumber<br>")
         user.Save("contact", "FolderPath: \\Mailbox - Alex Sample\Contacts", "TYPE: txt", "Body: " & user.Write("body.txt", "met at work"),
                   "OTHERFIELD: Dan Reader<br>Dan<br>Q<br>Reader<br>Acme\cama Inc<br><br>Reader\cama Dan<br>dan@mail.example<br>Dan<br>dan2@mail.example<br>Dan at home")
         User.AssertHolds(user.Items("Contacts").Single(), "Kind: 2", "FullName: Dan Reader", "ConversationTopic: Dan Reader",
@@ -49,7 +49,7 @@ Public Class CommandTests
         Dim user As New User
         user.Create()
         user.Save("appointment", "FolderPath: \\Mailbox - Alex Sample\Calendar", "SUBJECT: Dentist", "LOCATION: Main Street 5",
-                  "STARTDATE: Mar 12 2010 10:15", "ENDDATE: Mar 12 2010 11:00", "TYPE: txt", "timezone: UTC",
+                  "STARTDATE: 12 Mar 2010 10:15", "ENDDATE: 12 Mar 2010 11:00", "TYPE: txt", "timezone: UTC",
                   "Body: " & user.Write("body.txt", "bring the card"), "ATTACHMENT: " & user.Write("a.txt", "A"))
         User.AssertHolds(user.Items("Calendar").Single(), "Kind: 1", "Subject: Dentist", "SenderName: Dentist",
                          "Location: Main Street 5", "Start: 2010-03-12 10:15:00", "SentOn: 2010-03-12 10:15:00",
@@ -61,7 +61,7 @@ Public Class CommandTests
         Dim user As New User
         user.Create()
         user.Save("journal", "FolderPath: \\Mailbox - Alex Sample\Journal", "SUBJECT: Call with Dan", "FROM: Alex Sample",
-                  "DATE: Mar 12 2010 10:15", "Body: first\cama second<newlinebreak>next line", "TYPE: txt",
+                  "DATE: 12 Mar 2010 10:15", "Body: first\cama second<newlinebreak>next line", "TYPE: txt",
                   "ATTACHMENT: " & user.Write("a.txt", "A") & ";" & user.Write("b.txt", "B"))
         User.AssertHolds(user.Items("Journal").Single(), "Kind: 4", "Subject: Call with Dan", "ConversationTopic: Call with Dan",
                          "SenderName: Alex Sample", "SentOn: 2010-03-12 10:15:00", "Body: first, second\r\nnext line",
@@ -73,7 +73,7 @@ Public Class CommandTests
         Dim user As New User
         user.Create()
         user.Save("notes", "FolderPath: \\Mailbox - Alex Sample\Notes", "SUBJECT: Shopping", "FROM: Alex Sample",
-                  "DATE: Apr 2 2011 08:30", "Body: <b>milk</b><newlinebreak>bread\cama butter", "TYPE: html")
+                  "DATE: 2 Apr 2011 08:30", "Body: <b>milk</b><newlinebreak>bread\cama butter", "TYPE: html")
         User.AssertHolds(user.Items("Notes").Single(), "Kind: 5", "Subject: Shopping", "SenderName: Alex Sample",
                          "SentOn: 2011-04-02 08:30:00", "HTMLBody: <b>milk</b>\r\nbread, butter", "UnRead: True")
     End Sub

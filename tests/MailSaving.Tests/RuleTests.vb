@@ -12,7 +12,7 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Public Sub CreateSkipsShortLinesKeepsFoldersAndStopsAtAMissingStore()
+    Public Sub CreateSkipsShortLinesKeepsFoldersAndGoesOnAfterAMissingStore()
         Dim user As New User
         Dim skipped As String = Path.Combine(user.Root, "skipped.pst")
         user.Write("saving.txt",
@@ -31,7 +31,7 @@ Public Class RuleTests
         user.Run("create")
         Assert.False(Directory.Exists(skipped))
         Assert.Equal({"Mailbox - Alex Sample" & vbTab & user.Store}, user.Profile())
-        Assert.Equal({"Dates 9", "Log 11", "Memo 12", "Misc 18", "People 10", "Todo 13", "Todo/Today 13"}, user.Folders())
+        Assert.Equal({"After 18", "Dates 9", "Log 11", "Memo 12", "Misc 18", "People 10", "Todo 13", "Todo/Today 13"}, user.Folders())
     End Sub
 
     <Fact>
