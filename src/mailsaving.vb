@@ -233,7 +233,7 @@ Module mailsaving
         Dim SenderName As String
         Dim SentDate As String
         Dim Body As String
-        Dim attachment As String
+        Dim emailtype As String
         Dim attachments As String
 
         [structure] = ""
@@ -242,7 +242,7 @@ Module mailsaving
         Subject = ""
         SenderName = ""
         SentDate = ""
-        attachment = ""
+        emailtype = ""
         attachments = ""
         Try
             configpath = Application.StartupPath & "\mailsaving.txt"
@@ -261,12 +261,9 @@ Module mailsaving
                     ElseIf Strings.Left(line, 5) = "DATE:" Then
                         SentDate = Trim(Mid(line, InStr(line, "DATE:") + 5))
                     ElseIf Strings.Left(line, 11) = "ATTACHMENT:" Then
-                        ' ATTACHMENT holds the semicolon-separated file list and goes into
-                        ' attachments. TYPE holds the body format and goes into attachment.
-                        ' JournalSave receives them in that order.
                         attachments = Trim(Mid(line, InStr(line, "ATTACHMENT:") + 11))
                     ElseIf Strings.Left(line, 5) = "TYPE:" Then
-                        attachment = Trim(Mid(line, InStr(line, "TYPE:") + 5))
+                        emailtype = Trim(Mid(line, InStr(line, "TYPE:") + 5))
                     End If
                     ' Body is one line in the file, with "<newlinebreak>" standing for a line
                     ' break. This replacement runs after every line, while the "\cama" to comma
@@ -277,7 +274,7 @@ Module mailsaving
                 sr.Close()
             End If
             ' JournalSave runs even when mailsaving.txt is missing, with every field empty.
-            JournalSave(MailboxFolderPath, Subject, SenderName, SentDate, Body, attachments, "", attachment)
+            JournalSave(MailboxFolderPath, Subject, SenderName, SentDate, Body, attachments, "", emailtype)
         Catch ex As Exception
             journal = ""
         End Try
@@ -702,7 +699,7 @@ Module mailsaving
         Dim enddate As String
         Dim Body As String
         Dim Bodypath As String
-        Dim attachment As String
+        Dim emailtype As String
         Dim attachments As String
         Dim timezone As String
 
@@ -716,7 +713,7 @@ Module mailsaving
         Start = ""
         enddate = ""
         attachments = ""
-        attachment = ""
+        emailtype = ""
         timezone = ""
         Try
             configpath = Application.StartupPath & "\mailsaving.txt"
@@ -739,9 +736,7 @@ Module mailsaving
                     ElseIf Strings.Left(line1, 11) = "ATTACHMENT:" Then
                         attachments = Trim(Mid(line1, InStr(line1, "ATTACHMENT:") + 11))
                     ElseIf Strings.Left(line1, 5) = "TYPE:" Then
-                        ' TYPE is stored in attachment and ATTACHMENT in attachments.
-                        ' AppointmentSave takes the list first and the format second.
-                        attachment = Trim(Mid(line1, InStr(line1, "TYPE:") + 5))
+                        emailtype = Trim(Mid(line1, InStr(line1, "TYPE:") + 5))
                     ElseIf Strings.Left(line1, 9) = "timezone:" Then
                         timezone = Trim(Mid(line1, InStr(line1, "timezone:") + 9))
                     End If
@@ -762,7 +757,7 @@ Module mailsaving
             If MailboxFolderPath <> "" Then
                 ' Duration, BusyStatus and Categories are passed empty, so those branches in
                 ' AppointmentSave do not run from here.
-                AppointmentSave(MailboxFolderPath, Subject, Location, Start, enddate, "", "", "", Body, attachments, attachment, timezone)
+                AppointmentSave(MailboxFolderPath, Subject, Location, Start, enddate, "", "", "", Body, attachments, emailtype, timezone)
             End If
         Catch ex As Exception
             appointment = "true"
@@ -976,7 +971,7 @@ Module mailsaving
             Dim contactArray As Object
             Dim rdoSession As Redemption.RDOSession = New Redemption.RDOSessionClass
             Dim contactarrayNum As Integer
-            Dim firstname As String
+            Dim fullname As String
             rdoSession = CreateObject("Redemption.RDOSession")
             rdoSession.Logon()
 
@@ -995,12 +990,12 @@ Module mailsaving
                     ' so a record needs a trailing "<br>" for its last field to count.
                     If contactarrayNum > 0 Then
                         If Not contactArray(0) = "" Then
-                            firstname = contactArray(0)
+                            fullname = contactArray(0)
                             ' A two-character name equal to "ÿþ" becomes empty, and FullName is
                             ' then set to the empty string.
-                            If Len(firstname) = 2 Then firstname = Strings.Replace(firstname, "ÿþ", "")
-                            NewContactItem.FullName = firstname
-                            NewContactItem.ConversationTopic = firstname
+                            If Len(fullname) = 2 Then fullname = Strings.Replace(fullname, "ÿþ", "")
+                            NewContactItem.FullName = fullname
+                            NewContactItem.ConversationTopic = fullname
                         End If
                     End If
                     If contactarrayNum > 1 Then
@@ -1314,7 +1309,7 @@ Module mailsaving
         Dim emailtype As String
         Dim attachment As String
         Dim emaildate As String
-        Dim path As String
+        Dim line As String
         Dim fNum As Integer
         MailboxFolderPath = ""
         bpath = ""
@@ -1326,35 +1321,35 @@ Module mailsaving
         emailtype = ""
         attachment = ""
         emaildate = ""
-        Dim imaportfrom As String
-        imaportfrom = ""
+        Dim importfrom As String
+        importfrom = ""
         fNum = FreeFile()
         Try
             configpath = Application.StartupPath & "\mailsaving.txt"
             If IO.File.Exists(configpath) Then
                 Dim sr As IO.StreamReader = New IO.StreamReader(configpath)
                 While sr.Peek <> -1
-                    path = sr.ReadLine
-                    If Strings.Left(path, 11) = "FolderPath:" Then
-                        MailboxFolderPath = Trim(Mid(path, InStr(path, "FolderPath:") + 11))
-                    ElseIf Strings.Left(path, 8) = "SUBJECT:" Then
-                        Subject = Trim(Mid(path, InStr(path, "SUBJECT:") + 8))
-                    ElseIf Strings.Left(path, 3) = "TO:" Then
-                        to1 = Trim(Mid(path, InStr(path, "TO:") + 3))
-                    ElseIf Strings.Left(path, 3) = "CC:" Then
-                        cc = Trim(Mid(path, InStr(path, "CC:") + 3))
-                    ElseIf Strings.Left(path, 4) = "BCC:" Then
-                        bcc = Trim(Mid(path, InStr(path, "BCC:") + 4))
-                    ElseIf Strings.Left(path, 5) = "TYPE:" Then
-                        emailtype = Trim(Mid(path, InStr(path, "TYPE:") + 5))
-                    ElseIf Strings.Left(path, 5) = "ATTA:" Then
-                        attachment = Trim(Mid(path, InStr(path, "ATTA:") + 5))
-                    ElseIf Strings.Left(path, 5) = "DATE:" Then
-                        emaildate = Trim(Mid(path, InStr(path, "DATE:") + 5))
-                    ElseIf Strings.Left(path, 5) = "PATH:" Then
-                        imaportfrom = Trim(Mid(path, InStr(path, "PATH:") + 5))
-                    ElseIf Strings.Left(path, 6) = "BPATH:" Then
-                        bpath = Trim(Mid(path, InStr(path, "BPATH:") + 6))
+                    line = sr.ReadLine
+                    If Strings.Left(line, 11) = "FolderPath:" Then
+                        MailboxFolderPath = Trim(Mid(line, InStr(line, "FolderPath:") + 11))
+                    ElseIf Strings.Left(line, 8) = "SUBJECT:" Then
+                        Subject = Trim(Mid(line, InStr(line, "SUBJECT:") + 8))
+                    ElseIf Strings.Left(line, 3) = "TO:" Then
+                        to1 = Trim(Mid(line, InStr(line, "TO:") + 3))
+                    ElseIf Strings.Left(line, 3) = "CC:" Then
+                        cc = Trim(Mid(line, InStr(line, "CC:") + 3))
+                    ElseIf Strings.Left(line, 4) = "BCC:" Then
+                        bcc = Trim(Mid(line, InStr(line, "BCC:") + 4))
+                    ElseIf Strings.Left(line, 5) = "TYPE:" Then
+                        emailtype = Trim(Mid(line, InStr(line, "TYPE:") + 5))
+                    ElseIf Strings.Left(line, 5) = "ATTA:" Then
+                        attachment = Trim(Mid(line, InStr(line, "ATTA:") + 5))
+                    ElseIf Strings.Left(line, 5) = "DATE:" Then
+                        emaildate = Trim(Mid(line, InStr(line, "DATE:") + 5))
+                    ElseIf Strings.Left(line, 5) = "PATH:" Then
+                        importfrom = Trim(Mid(line, InStr(line, "PATH:") + 5))
+                    ElseIf Strings.Left(line, 6) = "BPATH:" Then
+                        bpath = Trim(Mid(line, InStr(line, "BPATH:") + 6))
                     End If
                 End While
                 sr.Close()
@@ -1367,7 +1362,7 @@ Module mailsaving
                     bpath1.Close()
                 End If
 
-                emailsaving(MailboxFolderPath, Subject, to1, cc, bcc, emailtype, attachment, emaildate, imaportfrom, body)
+                emailsaving(MailboxFolderPath, Subject, to1, cc, bcc, emailtype, attachment, emaildate, importfrom, body)
             End If
         Catch ex As Exception
             MsgBox(ex.Message.ToString)
@@ -1376,10 +1371,10 @@ Module mailsaving
         mail = "save"
     End Function
     ''' <summary>
-    ''' Creates a message from the file at imaportfrom, then sets subject, recipients, body and
+    ''' Creates a message from the file at importfrom, then sets subject, recipients, body and
     ''' dates from the values read, and adds attachments. Returns "true" in every case.
     ''' </summary>
-    Function emailsaving(ByVal MailboxFolderPath As String, ByVal Subject As String, ByVal emailto As String, ByVal cc As String, ByVal bcc As String, ByVal emailtype As String, ByVal attachment As String, ByVal emaildate As String, ByVal imaportfrom As String, ByVal body As String) As String
+    Function emailsaving(ByVal MailboxFolderPath As String, ByVal Subject As String, ByVal emailto As String, ByVal cc As String, ByVal bcc As String, ByVal emailtype As String, ByVal attachment As String, ByVal emaildate As String, ByVal importfrom As String, ByVal body As String) As String
         Dim rdoMailbox1 As Redemption.RDOFolder
         Dim rdoSession As Redemption.RDOSession = New Redemption.RDOSessionClass
         Dim NewMailItem As Redemption.RDOMail
@@ -1396,7 +1391,7 @@ Module mailsaving
                     ' only until the message is first saved.
                     NewMailItem.Sent = True
                     NewMailItem.UnRead = True
-                    NewMailItem.Import(imaportfrom, 1024)
+                    NewMailItem.Import(importfrom, 1024)
                     ' Subject and ConversationTopic are assigned unconditionally, so an empty
                     ' SUBJECT clears the imported subject.
                     NewMailItem.Subject = Subject
