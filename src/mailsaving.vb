@@ -17,7 +17,6 @@ Module mailsaving
     ''' </summary>
     Private rdoSession As Redemption.RDOSession = New Redemption.RDOSessionClass
     Private tempFolderType As String
-    Private messageFlag As String
     Sub main()
         ' Every space-separated token is read and the last one wins, so "x mail" and "mail" choose
         ' the same routine. An empty command line gives one empty token, which falls through to
@@ -180,10 +179,8 @@ Module mailsaving
         Try
             Dim rdoSession As Redemption.RDOSession = CreateObject("Redemption.RDOSession")
             Dim Store As Redemption.RDOStore
-            Dim totalcount As Integer
             rdoSession.Logon()
             If rdoSession.LoggedOn Then
-                totalcount = rdoSession.Stores.Count
                 Store = rdoSession.Stores.AddPSTStore(storepath, 2, storename)
                 Store.Name = storename
                 MailBoxName = storename
@@ -228,7 +225,6 @@ Module mailsaving
         Dim configpath As String
         Dim line As String
         Dim MailboxFolderPath As String
-        Dim [structure] As String
         Dim Subject As String
         Dim SenderName As String
         Dim SentDate As String
@@ -236,7 +232,6 @@ Module mailsaving
         Dim emailtype As String
         Dim attachments As String
 
-        [structure] = ""
         MailboxFolderPath = ""
         Body = ""
         Subject = ""
@@ -775,7 +770,6 @@ Module mailsaving
             Dim p As Integer
             Dim pos As Integer
             Dim sAttach As String
-            Dim File As String
             Dim l As Integer
             Dim sfiles As String
             p = 1
@@ -802,9 +796,9 @@ Module mailsaving
                                 p = pos + 1
                                 NewApptItem.Attachments.Add(sAttach)
                             Else
-                                File = Mid(sfiles, p)
+                                sAttach = Mid(sfiles, p)
                                 p = l
-                                NewApptItem.Attachments.Add(File)
+                                NewApptItem.Attachments.Add(sAttach)
                             End If
                         End While
                     End If
@@ -969,10 +963,9 @@ Module mailsaving
             Dim NewContactItem As Object
             Dim contactstr As String
             Dim contactArray As Object
-            Dim rdoSession As Redemption.RDOSession = New Redemption.RDOSessionClass
+            Dim rdoSession As Redemption.RDOSession = CreateObject("Redemption.RDOSession")
             Dim contactarrayNum As Integer
             Dim fullname As String
-            rdoSession = CreateObject("Redemption.RDOSession")
             rdoSession.Logon()
 
             If rdoSession.LoggedOn Then
@@ -1283,7 +1276,6 @@ Module mailsaving
                     NewContactItem.Save()
                     NewContactItem = Nothing
                     rdoMailbox1 = Nothing
-                    NewContactItem = Nothing
                 End If
             End If
             rdoSession.Logoff()
@@ -1310,7 +1302,6 @@ Module mailsaving
         Dim attachment As String
         Dim emaildate As String
         Dim line As String
-        Dim fNum As Integer
         MailboxFolderPath = ""
         bpath = ""
         body = ""
@@ -1323,7 +1314,6 @@ Module mailsaving
         emaildate = ""
         Dim importfrom As String
         importfrom = ""
-        fNum = FreeFile()
         Try
             configpath = Application.StartupPath & "\mailsaving.txt"
             If IO.File.Exists(configpath) Then
@@ -1365,7 +1355,7 @@ Module mailsaving
                 emailsaving(MailboxFolderPath, Subject, to1, cc, bcc, emailtype, attachment, emaildate, importfrom, body)
             End If
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
             mail = "save"
         End Try
         mail = "save"
